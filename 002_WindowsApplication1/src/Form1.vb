@@ -270,7 +270,7 @@ Public Class Form1
         Dim sOut As String
         Dim asSplit() As String
 
-        asSplit = Split(FullName, "\")
+        asSplit = Split(FullName.Replace("/", "\"), "\")
         Name = asSplit(UBound(asSplit))
         ReDim Preserve asSplit(UBound(asSplit) - 1)
         If Path = True Then
