@@ -340,7 +340,7 @@ Module General
         End Try
 
     End Function
-    Sub formClosing(ByVal DockableWindow As Inventor.DockableWindow, ByVal BeforeOrAfter As Inventor.EventTimingEnum, ByVal Context As Inventor.NameValueMap, ByRef HandlingCode As Inventor.HandlingCodeEnum)
+    Sub formClosing(ByVal DockableWindow As Inventor.DockableWindow, ByVal BeforeOrAfter As Inventor.EventTimingEnum, ByVal Context As Inventor.NameValueMap, ByRef HandlingCode As Inventor.HandlingCodeEnum) Handles dockablewindowevents.OnHide
         MySetting.SetValue("OPTIONS", "Visible", "False")
         IsStarted = False
     End Sub

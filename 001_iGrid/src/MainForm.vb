@@ -549,7 +549,7 @@ Public Class MainForm
                             If Not IsNormteil(MyInvComp) Then
                                 SetProperty(MyInvComp.Definition.Document, MyNode.Parent.DataKeyString, MyNode.DataKeyString, e.NewText)
                             Else
-                                MessageBox.Show(Helper.GetPathfromString(CObj(MyInvComp).FullFileName, False) & " ist ein Normteil")
+                                MessageBox.Show(Helper.GetPathfromString(invDoc.FullFileName, False) & " ist ein Normteil")
                             End If
                         Else
                             MessageBox.Show(Helper.GetPathfromString(MyInvComp.Definition.Document.FullFileName, False) & " ist schreibgeschützt")
@@ -715,6 +715,7 @@ Public Class MainForm
             End If
 
             aktualisieren()
+            MySetting.SetValue("FAVORITEN", "Favoriten", Join(FavArray, ","))
         Catch ex As Exception
             Helper.ErrLog(ex.StackTrace)
         End Try

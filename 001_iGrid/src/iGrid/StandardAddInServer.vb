@@ -135,7 +135,7 @@ Namespace iGrid
                                                 Handles mEventsObj.OnBrowserNodeActivate
         End Sub
 
-        Private Sub oUInterEvents_OnResetRibbonInterface(ByVal Context As Inventor.NameValueMap)
+        Private Sub oUInterEvents_OnResetRibbonInterface(ByVal Context As Inventor.NameValueMap) Handles oUInterEvents.OnResetRibbonInterface
             CreateOrUpdateRibbonUserInterface()
         End Sub
 
