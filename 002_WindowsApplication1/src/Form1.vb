@@ -108,7 +108,7 @@ Public Class Form1
 
         TMPPath = TargetPath & "\TMP"
         ParentSourcePath = GetPathfromString(System.Reflection.Assembly.GetExecutingAssembly().Location, True)
-        ProgramDataPath = "C:\ProgramData\NORVIBEX\" & AddinNameandFolder
+        ProgramDataPath = "C:/ProgramData/NORVIBEX/" & AddinNameandFolder
 
         Label1.Parent = PictureBox1
         CheckBox1.Parent = PictureBox1
@@ -166,6 +166,10 @@ Public Class Form1
             If TextBox1.Text.EndsWith("\") Then
                 TextBox1.Text = TextBox1.Text.Substring(0, TextBox1.Text.Length - 1)
             End If
+            TargetPath = TextBox1.Text
+            InstallationPath = TargetPath & "\" & AddinNameandFolder
+            startProzess = Path.GetFullPath(InstallationPath & "\AddInCreator.exe")
+            TMPPath = TargetPath & "\TMP"
             ProgressBar1.Value = 2
             'Ordner anlegen
             If DirectoryMustExist = False Then
