@@ -748,7 +748,7 @@ Public Class MainForm
                 ' The cast fails for non-part documents; the error is logged and no material is
                 ' changed.
                 Dim MyDoc As Inventor.PartDocument = SelDoc
-                MyDoc.ActiveMaterial = MaterialAssetArray(cbMat.SelectedIndex)
+                MyDoc.ActiveMaterial = MaterialAssetArray(Array.IndexOf(MaterialArray, cbMat.SelectedItem))
                 MyDoc.Update()
                 MaterialCell.Text = cbMat.Text
                 Try
@@ -765,7 +765,7 @@ Public Class MainForm
                     ' message.
                     If MyRef.DefinitionDocumentType = Inventor.DocumentTypeEnum.kPartDocumentObject Then
                         Dim MyDoc As Inventor.PartDocument = MyRef.Definition.Document
-                        MyDoc.ActiveMaterial = MaterialAssetArray(cbMat.SelectedIndex)
+                        MyDoc.ActiveMaterial = MaterialAssetArray(Array.IndexOf(MaterialArray, cbMat.SelectedItem))
                         MyDoc.Update()
                     End If
                 Catch ex As Exception
