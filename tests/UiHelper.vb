@@ -1,8 +1,8 @@
 Imports System.Reflection
 
 ''' <summary>
-''' Drives forms the way a person does: their own event handlers, and modal message boxes that
-''' are closed once they show.
+''' Drives forms the way a person does: their own event handlers, and modal windows that are
+''' answered once they show.
 ''' </summary>
 Friend Module UiHelper
     ''' <summary>
@@ -13,15 +13,21 @@ Friend Module UiHelper
     End Function
 
     ''' <summary>
-    ''' Runs the action; every message box that it opens is closed, and their texts are returned.
+    ''' Runs the action. Each message box that it opens is closed and its text returned; a dialog
+    ''' of type T is handed to answer once, from the dialog's own message loop.
     ''' </summary>
-    Function ClosingMessageBoxes(ByVal action As Action) As List(Of String)
+    Function ClosingMessageBoxes(Of T As Form)(ByVal action As Action, ByVal answer As Action(Of T)) As List(Of String)
         Dim texts As New List(Of String)
+        Dim answered As New HashSet(Of Form)
         Dim closer As New Timer With {.Interval = 50}
         AddHandler closer.Tick, Sub()
-                                    For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType.Name = "MessageBoxForm").ToList
-                                        texts.Add(CStr(box.GetType.GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(box)))
-                                        box.Close()
+                                    For Each shown As Form In Application.OpenForms.Cast(Of Form).ToList
+                                        If shown.GetType.Name = "MessageBoxForm" Then
+                                            texts.Add(CStr(shown.GetType.GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(shown)))
+                                            shown.Close()
+                                        ElseIf TypeOf shown Is T AndAlso shown.Modal AndAlso answered.Add(shown) Then
+                                            shown.BeginInvoke(Sub() answer(shown))
+                                        End If
                                     Next
                                 End Sub
         closer.Start()
@@ -31,5 +37,9 @@ Friend Module UiHelper
             closer.Dispose()
         End Try
         Return texts
+    End Function
+
+    Function ClosingMessageBoxes(ByVal action As Action) As List(Of String)
+        Return ClosingMessageBoxes(Of Form)(action, Sub(dialog) dialog.Close())
     End Function
 End Module
