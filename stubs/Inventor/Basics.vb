@@ -74,54 +74,32 @@ End Class
 
 ''' <summary>A collection the caller fills (Inventor makes it with TransientObjects.CreateObjectCollection).</summary>
 Public Class ObjectCollection
-    Implements IEnumerable
-    Private ReadOnly Items As New List(Of Object)
+    Inherits ItemList(Of Object)
 
     Public Sub Add(Item As Object)
         Items.Add(Item)
     End Sub
 
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
-
     Default Public ReadOnly Property Item(Index As Integer) As Object
         Get
             Return At(Items, Index)
         End Get
     End Property
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return Items.GetEnumerator()
-    End Function
 End Class
 
 ''' <summary>A read-only list of objects handed out by Inventor (e.g. the entities of a selection event).</summary>
 Public Class ObjectsEnumerator
-    Implements IEnumerable
-    Private ReadOnly Items As List(Of Object)
+    Inherits ItemList(Of Object)
 
     Friend Sub New(items As IEnumerable(Of Object))
-        Me.Items = New List(Of Object)(items)
+        Me.Items.AddRange(items)
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
 
     Default Public ReadOnly Property Item(Index As Integer) As Object
         Get
             Return At(Items, Index)
         End Get
     End Property
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return Items.GetEnumerator()
-    End Function
 End Class
 
 Public Class SoftwareVersion
@@ -149,19 +127,24 @@ Public Class AssetLibrary
 End Class
 
 Public Class AssetsEnumerator
-    Implements IEnumerable
-    Friend ReadOnly Items As New List(Of MaterialAsset)
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
+    Inherits ItemList(Of MaterialAsset)
 
     ''' <summary>By 1-based index or by DisplayName; throws when there is no such asset.</summary>
     Default Public ReadOnly Property Item(Index As Object) As MaterialAsset
         Get
             Return Find(Items, Index, Function(a, s) a.DisplayName = s, "Asset")
+        End Get
+    End Property
+End Class
+
+''' <summary>What the collections share: their items, Count and For Each.</summary>
+Public MustInherit Class ItemList(Of T)
+    Implements IEnumerable
+    Friend ReadOnly Items As New List(Of T)
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return Items.Count
         End Get
     End Property
 

@@ -7,29 +7,18 @@
 ' occurrenceName=part file path relative to the assembly's folder. Nothing is saved back.
 
 Public Class Documents
-    Implements IEnumerable
+    Inherits ItemList(Of Document)
     Private ReadOnly App As Application
-    Private ReadOnly Items As New List(Of Document)
 
     Friend Sub New(app As Application)
         Me.App = app
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
 
     Default Public ReadOnly Property Item(Index As Integer) As Document
         Get
             Return At(Items, Index)
         End Get
     End Property
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return Items.GetEnumerator()
-    End Function
 
     ''' <summary>Opens a document file; for a file already open, returns that document. An assembly's
     ''' occurrence files are opened too. The document is not activated (see Document.Activate).</summary>
@@ -217,24 +206,13 @@ Public Class AssemblyComponentDefinition
 End Class
 
 Public Class ComponentOccurrences
-    Implements IEnumerable
-    Friend ReadOnly Items As New List(Of ComponentOccurrence)
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
+    Inherits ItemList(Of ComponentOccurrence)
 
     Default Public ReadOnly Property Item(Index As Integer) As ComponentOccurrence
         Get
             Return At(Items, Index)
         End Get
     End Property
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return Items.GetEnumerator()
-    End Function
 End Class
 
 Public Class ComponentOccurrence
@@ -262,29 +240,18 @@ End Class
 ''' <summary>Select and SelectMultiple add to the set and raise UserInputEvents.OnSelect once with the
 ''' entities just selected; Clear empties it and raises OnUnSelect with the removed ones.</summary>
 Public Class SelectSet
-    Implements IEnumerable
-    Private ReadOnly Items As New List(Of Object)
+    Inherits ItemList(Of Object)
     Private ReadOnly Events As UserInputEvents
 
     Friend Sub New(events As UserInputEvents)
         Me.Events = events
     End Sub
 
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
-
     Default Public ReadOnly Property Item(Index As Integer) As Object
         Get
             Return At(Items, Index)
         End Get
     End Property
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return Items.GetEnumerator()
-    End Function
 
     Public Sub Clear()
         If Items.Count = 0 Then Return
@@ -316,9 +283,8 @@ End Class
 
 ''' <summary>The four standard sets in Inventor's order, then any other set the file has.</summary>
 Public Class PropertySets
-    Implements IEnumerable
+    Inherits ItemList(Of PropertySet)
     Friend Const ContentLibrary = "{B9600981-DEE8-4547-8D7C-E525B3A1727A}"
-    Friend ReadOnly Items As New List(Of PropertySet)
 
     ' Name, DisplayName, InternalName; the first four are in every document.
     Private Shared ReadOnly Known As String(,) = {
@@ -334,22 +300,12 @@ Public Class PropertySets
         Next
     End Sub
 
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
-
     ''' <summary>By Name, DisplayName, InternalName or 1-based index; throws when there is no such set.</summary>
     Default Public ReadOnly Property Item(Index As Object) As PropertySet
         Get
             Return Find(Items, Index, Function(p, s) p.Name = s OrElse p.DisplayName = s OrElse p.InternalName = s, "Property set")
         End Get
     End Property
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return Items.GetEnumerator()
-    End Function
 
     Friend Function GetOrAdd(name As String) As PropertySet
         Dim found = Items.Find(Function(p) p.Name = name OrElse p.DisplayName = name OrElse p.InternalName = name)
@@ -365,8 +321,7 @@ Public Class PropertySets
 End Class
 
 Public Class PropertySet
-    Implements IEnumerable
-    Friend ReadOnly Items As New List(Of [Property])
+    Inherits ItemList(Of [Property])
     Friend ReadOnly BuiltIn As Boolean
 
     Friend Sub New(name As String, displayName As String, internalName As String, builtIn As Boolean)
@@ -379,12 +334,6 @@ Public Class PropertySet
     Public ReadOnly Property Name As String
     Public ReadOnly Property DisplayName As String
     Public ReadOnly Property InternalName As String
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
 
     ''' <summary>By Name, DisplayName or 1-based index; throws when there is no such property.</summary>
     Default Public ReadOnly Property Item(Index As Object) As [Property]
@@ -401,10 +350,6 @@ Public Class PropertySet
         Dim p As New [Property](Me, n, PropValue)
         Items.Add(p)
         Return p
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return Items.GetEnumerator()
     End Function
 
     Friend Function Find(name As String) As [Property]

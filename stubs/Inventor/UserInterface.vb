@@ -60,14 +60,7 @@ Public Class Ribbon
 End Class
 
 Public Class RibbonTabs
-    Implements IEnumerable
-    Friend ReadOnly Items As New List(Of RibbonTab)
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
+    Inherits ItemList(Of RibbonTab)
 
     ''' <summary>By InternalName or 1-based index; throws when there is no such tab.</summary>
     Default Public ReadOnly Property Item(Index As Object) As RibbonTab
@@ -85,10 +78,6 @@ Public Class RibbonTabs
         Insert(Items, tab, Function(t) t.InternalName, TargetTabInternalName, InsertBeforeTargetTab)
         Return tab
     End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return Items.GetEnumerator()
-    End Function
 End Class
 
 Public Class RibbonTab
@@ -103,14 +92,7 @@ Public Class RibbonTab
 End Class
 
 Public Class RibbonPanels
-    Implements IEnumerable
-    Private ReadOnly Items As New List(Of RibbonPanel)
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
+    Inherits ItemList(Of RibbonPanel)
 
     ''' <summary>Throws when a panel with this InternalName exists in the tab.</summary>
     Public Function Add(DisplayName As String, InternalName As String, ClientId As String,
@@ -119,10 +101,6 @@ Public Class RibbonPanels
         Dim panel As New RibbonPanel(DisplayName, InternalName)
         Insert(Items, panel, Function(p) p.InternalName, TargetPanelInternalName, InsertBeforeTargetPanel)
         Return panel
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return Items.GetEnumerator()
     End Function
 End Class
 
@@ -138,14 +116,7 @@ Public Class RibbonPanel
 End Class
 
 Public Class CommandControls
-    Implements IEnumerable
-    Private ReadOnly Items As New List(Of CommandControl)
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
+    Inherits ItemList(Of CommandControl)
 
     Public Function AddButton(ButtonDefinition As ButtonDefinition, Optional UseLargeIcon As Boolean = False, Optional ShowText As Boolean = True,
                               Optional TargetControlInternalName As String = "", Optional InsertBeforeTargetControl As Boolean = False) As CommandControl
@@ -160,10 +131,6 @@ Public Class CommandControls
     Private Function Add(control As CommandControl, target As String, before As Boolean) As CommandControl
         Insert(Items, control, Function(c) c.InternalName, target, before)
         Return control
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return Items.GetEnumerator()
     End Function
 End Class
 
