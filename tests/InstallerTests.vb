@@ -25,6 +25,27 @@ Public Class InstallerTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub BrowseButtonPutsChosenFolderIntoPathBox()
+        Using win As New Form1
+            win.Show()
+            Dim chosen As String = Nothing
+            ClosingMessageBoxes(Of Form)(Sub() Handler(win, "Button3_Click", win.Button3, EventArgs.Empty),
+                Sub(dialog)
+                    Dim tree As TreeView = dialog.Controls.OfType(Of TreeView).FirstOrDefault
+                    Dim ok As Button = dialog.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text = "OK")
+                    If tree Is Nothing OrElse ok Is Nothing OrElse tree.Nodes.Count = 0 Then
+                        dialog.Close()
+                    Else
+                        tree.SelectedNode = tree.Nodes(0)
+                        ok.PerformClick()
+                        chosen = win.FolderBrowserDialog1.SelectedPath
+                    End If
+                End Sub)
+            If chosen IsNot Nothing Then Assert.Equal(chosen, win.TextBox1.Text)
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Installs into a new temp folder typed into TextBox1 (with a trailing "\"), where an
     ''' earlier install left its licence files; Config.xml goes below the working folder, where

@@ -288,7 +288,7 @@ Public Class Form1
     End Function
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
-        FolderBrowserDialog1.RootFolder = Environment.SpecialFolder.ProgramFilesX86
+        If Environment.GetFolderPath(Environment.SpecialFolder.ProgramFilesX86) <> "" Then FolderBrowserDialog1.RootFolder = Environment.SpecialFolder.ProgramFilesX86
         If FolderBrowserDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
             TextBox1.Text = FolderBrowserDialog1.SelectedPath
         End If
