@@ -87,6 +87,11 @@ Public Class GridTests
         Grid.tbSearch.Text = ""
         Assert.Equal({"Part Number", "Description", "Material"}, Texts(Group(Tracking).Nodes))
         Assert.False(Group(Tracking).Expanded)
+        ' No expand state at all: the empty box still gives each group its full list back.
+        ExpArray = Nothing
+        Grid.tbSearch.Text = "pA"
+        Grid.tbSearch.Text = ""
+        Assert.Equal({"Part Number", "Description", "Material"}, Texts(Group(Tracking).Nodes))
     End Sub
 
     <Fact>
@@ -107,6 +112,14 @@ Public Class GridTests
         Assert.Equal("aus Favoriten entfernen", Grid.FavoritenToolStripMenuItem.Text)
         Handler(Grid, "FavoritenToolStripMenuItem_Click", Grid.FavoritenToolStripMenuItem, EventArgs.Empty)
         Assert.DoesNotContain("Title", Settings.GetValue("FAVORITEN", "Favoriten").Split(","c))
+        Grid.mnu.Close()
+
+        ' With no favourites list at all, the first one can still be added from the menu.
+        Grid.CheckBoxX1.Checked = False
+        FavArray = Nothing
+        MouseDown(Row(Tracking, "Description"), MouseButtons.Right)
+        Handler(Grid, "FavoritenToolStripMenuItem_Click", Grid.FavoritenToolStripMenuItem, EventArgs.Empty)
+        Assert.Equal("Description", Settings.GetValue("FAVORITEN", "Favoriten"))
         Grid.mnu.Close()
     End Sub
 

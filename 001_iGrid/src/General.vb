@@ -113,7 +113,7 @@ Module General
 
 
     Public Sub DeleteUDP(ByRef d As Inventor.Document, ByVal Name As String)
-        If XMLSettings.Helper.IssWriteProtection(d.FullFileName) Then Exit Sub
+        If d IsNot Nothing AndAlso XMLSettings.Helper.IssWriteProtection(d.FullFileName) Then Exit Sub
         If Not Name Is Nothing And Not d Is Nothing Then
             Try
                 d.PropertySets.Item("{D5CDD505-2E9C-101B-9397-08002B2CF9AE}").Item(Name).Delete()
@@ -123,7 +123,7 @@ Module General
     End Sub
 
     Public Sub SetUDP(ByRef d As Inventor.Document, ByVal Name As String, ByVal value As String)
-        If XMLSettings.Helper.IssWriteProtection(d.FullFileName) Then Exit Sub
+        If d IsNot Nothing AndAlso XMLSettings.Helper.IssWriteProtection(d.FullFileName) Then Exit Sub
         If Not value Is Nothing Then
             If Not Name Is Nothing And Not d Is Nothing Then
                 Try
@@ -149,7 +149,7 @@ Module General
         Return Nothing
     End Function
     Public Sub SetProperty(ByRef d As Inventor.Document, ByVal Propertyset As String, ByVal Name As String, ByVal value As String)
-        If XMLSettings.Helper.IssWriteProtection(d.FullFileName) Then Exit Sub
+        If d IsNot Nothing AndAlso XMLSettings.Helper.IssWriteProtection(d.FullFileName) Then Exit Sub
         If Not Propertyset Is Nothing Then
             If Not value Is Nothing Then
                 If Not Name Is Nothing And Not d Is Nothing Then

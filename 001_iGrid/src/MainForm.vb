@@ -299,7 +299,7 @@ Public Class MainForm
                 Else
                     For Each MyRoot As Node In PropertyTree.Nodes
                         blLassEvent = True
-                        If ExpArray.Contains(MyRoot.Text) Then
+                        If ExpArray IsNot Nothing AndAlso ExpArray.Contains(MyRoot.Text) Then
                             MyRoot.Expand()
                         Else
                             MyRoot.Collapse()
@@ -628,7 +628,7 @@ Public Class MainForm
 
                     Else
                         FavoritenToolStripMenuItem.Text = "zu Favoriten hinzufügen"
-                        If FavArray.Contains(e.Node.Text) Then
+                        If FavArray IsNot Nothing AndAlso FavArray.Contains(e.Node.Text) Then
                             FavoritenToolStripMenuItem.Enabled = False
                         End If
                     End If
@@ -695,7 +695,7 @@ Public Class MainForm
                 Else
 
                     Try
-                        If Not FavArray.Contains(MyText) Then
+                        If FavArray Is Nothing OrElse Not FavArray.Contains(MyText) Then
                             Dim upperbound As Integer
                             Try
                                 upperbound = FavArray.GetUpperBound(0) + 1
