@@ -66,31 +66,31 @@ Public Class MainForm
                             Try
                                 If CheckBoxX1.Checked AndAlso Not FavArray.Contains(propertyiter.DisplayName) Then Continue For
 
-                                ' Ext starts as a fresh node so that the catch below can fill it
+                                ' PropNode starts as a fresh node so that the catch below can fill it
                                 ' in when Find has no match for this property.
-                                Dim Ext As New Node
+                                Dim PropNode As New Node
                                 Try
-                                    Ext = rootNode.Nodes.Find(propertyiter.DisplayName, True)(0)
+                                    PropNode = rootNode.Nodes.Find(propertyiter.DisplayName, True)(0)
 
                                 Catch ex As Exception
-                                    Ext.Text = propertyiter.DisplayName
-                                    Ext.Selectable = True
-                                    Ext.Editable = False
+                                    PropNode.Text = propertyiter.DisplayName
+                                    PropNode.Selectable = True
+                                    PropNode.Editable = False
 
                                     Dim MyCell As New Cell
                                     MyCell.Editable = True
                                     MyCell.Selectable = True
                                     MyCell.Text = propertyiter.Value.ToString()
 
-                                    Ext.DataKeyString = propertyiter.Name
-                                    Ext.Tag = propertyiter
-                                    Ext.Name = propertyiter.DisplayName
-                                    Ext.Cells.Add(MyCell)
-                                    rootNode.Nodes.Add(Ext)
+                                    PropNode.DataKeyString = propertyiter.Name
+                                    PropNode.Tag = propertyiter
+                                    PropNode.Name = propertyiter.DisplayName
+                                    PropNode.Cells.Add(MyCell)
+                                    rootNode.Nodes.Add(PropNode)
                                 End Try
                                 Try
                                     ' Cells(1) is the value cell; Cells(0) holds the node text.
-                                    Dim vorwert As String = Ext.Cells(1).Text
+                                    Dim vorwert As String = PropNode.Cells(1).Text
 
                                     ' A node created just above compares equal to itself and keeps
                                     ' its value. Any later document with a different value turns
@@ -99,13 +99,13 @@ Public Class MainForm
                                     If vorwert = propertyiter.Value.ToString Then Continue For
 
                                     Try
-                                        Ext.Cells(1).Text = "<variiert>"
+                                        PropNode.Cells(1).Text = "<variiert>"
                                     Catch ex As Exception
                                         Dim MyCell As New Cell
                                         MyCell.Editable = True
                                         MyCell.Selectable = True
                                         MyCell.Text = "<variiert>"
-                                        Ext.Cells.Add(MyCell)
+                                        PropNode.Cells.Add(MyCell)
                                     End Try
                                 Catch ex As Exception
 
@@ -159,43 +159,43 @@ Public Class MainForm
                     Root.Cells.Add(MyCell)
                 End If
                 Call PropertyTree.Nodes.Add(Root)
-                ' Friends collects every child node of the group and is stored in Root.Tag.
+                ' ChildNodes collects every child node of the group and is stored in Root.Tag.
                 ' Search, the favourites filter and refresh all rebuild the visible children from
                 ' it.
-                Dim Friends() As Node = Nothing
+                Dim ChildNodes() As Node = Nothing
                 For Each oProperty As Inventor.Property In oPropertySet
                     Try
                         Dim upperbound As Integer
                         Try
-                            ' While Friends is Nothing, GetUpperBound throws, so the first slot is
+                            ' While ChildNodes is Nothing, GetUpperBound throws, so the first slot is
                             ' 0. After three nodes, the upper bound is 2 and the next slot is 3.
-                            upperbound = Friends.GetUpperBound(0) + 1
+                            upperbound = ChildNodes.GetUpperBound(0) + 1
                         Catch ex As Exception
                             upperbound = 0
                         End Try
-                        Dim friends_target As New Node(oProperty.DisplayName)
-                        friends_target.Selectable = True
-                        friends_target.Editable = False
+                        Dim ChildNode As New Node(oProperty.DisplayName)
+                        ChildNode.Selectable = True
+                        ChildNode.Editable = False
 
                         Dim MyCell As New Cell
                         MyCell.Editable = True
                         MyCell.Selectable = True
                         MyCell.Text = oProperty.Value.ToString()
-                        friends_target.DataKeyString = oProperty.Name
-                        friends_target.Tag = oProperty
-                        friends_target.Name = oProperty.DisplayName
-                        friends_target.Cells.Add(MyCell)
+                        ChildNode.DataKeyString = oProperty.Name
+                        ChildNode.Tag = oProperty
+                        ChildNode.Name = oProperty.DisplayName
+                        ChildNode.Cells.Add(MyCell)
                         ' The array grows only after the node has been built. A property whose
                         ' Value.ToString throws is left out of both the tree and Tag.
-                        ReDim Preserve Friends(upperbound)
-                        Friends(upperbound) = friends_target
-                        Root.Nodes.Add(friends_target)
+                        ReDim Preserve ChildNodes(upperbound)
+                        ChildNodes(upperbound) = ChildNode
+                        Root.Nodes.Add(ChildNode)
                     Catch
                     End Try
                 Next
                 ' A set that has no readable properties gets no Tag, and the rebuild loops then
                 ' leave it empty.
-                If Friends IsNot Nothing Then Root.Tag = Friends
+                If ChildNodes IsNot Nothing Then Root.Tag = ChildNodes
                 ' Only the visible collection is sorted. Tag keeps Inventor's enumeration order,
                 ' so views rebuilt from Tag show that order.
                 Root.Nodes.Sort()
@@ -417,7 +417,7 @@ Public Class MainForm
 
                     For Each item As Inventor.ComponentOccurrence In MultiSelDocs
                         If item.DefinitionDocumentType = Inventor.DocumentTypeEnum.kPartDocumentObject Then
-                            Gwin.ReadProps(Gwin.GetPropSet(CType(item.Definition.Document, Inventor.Document)))
+                            Gwin.ReadProps(Gwin.GetPropSet(item.Definition.Document))
 
                         End If
                     Next
@@ -578,16 +578,16 @@ Public Class MainForm
                 End Try
                 If MyNode.Text.ToLower = "material" Then
                     Try
-                        Dim Skuld As String = e.Cell.Text
+                        Dim CellText As String = e.Cell.Text
                         ' When the name cell itself is clicked, its text equals the node text
                         ' "Material", so the combo is removed instead of being shown.
-                        If Skuld.ToLower <> "material" Then
+                        If CellText.ToLower <> "material" Then
                             ' Matload stops cbMat_SelectedIndexChanged from applying a material
                             ' while the list is refilled and preset.
                             Matload = True
                             cbMat.Items.Clear()
                             cbMat.Items.AddRange(MaterialArray)
-                            cbMat.Text = Skuld
+                            cbMat.Text = CellText
                             cbMat.Sorted = True
                             MaterialCell = e.Cell
                             MaterialCell.HostedControl = cbMat
