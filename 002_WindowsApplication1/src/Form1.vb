@@ -48,7 +48,7 @@ Public Class Form1
         Dim BuildInUser As SecurityIdentifier = Nothing
 
         Try
-            Dim FileInfo As DirectoryInfo = New DirectoryInfo(FolderPath)
+            Dim FolderInfo As DirectoryInfo = New DirectoryInfo(FolderPath)
             Dim DirectorySec As DirectorySecurity = New DirectorySecurity()
             'EveryOne
             Try
@@ -72,7 +72,7 @@ Public Class Form1
             Catch ex As Exception
             End Try
 
-            FileInfo.SetAccessControl(DirectorySec)
+            FolderInfo.SetAccessControl(DirectorySec)
         Catch ex As Exception
             Return False
         End Try
@@ -185,9 +185,9 @@ Public Class Form1
                 'Ordner löschen 
                 If Directory.Exists(InstallationPath) Then
                     If Not Directory.Exists(TMPPath) Then
-                        My.Computer.FileSystem.CreateDirectory(TargetPath & "\TMP")
+                        My.Computer.FileSystem.CreateDirectory(TMPPath)
                         ' Set FolderPermission 
-                        SetFolderNTFSPermissions(TargetPath & "\TMP")
+                        SetFolderNTFSPermissions(TMPPath)
                     End If
 
                     If File.Exists(InstallationPath & "\" & AddinNameandFolder & ".dat") Then
